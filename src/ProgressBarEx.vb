@@ -161,6 +161,17 @@ Public Class ProgressBarEx
         End Set
     End Property
 
+    <DefaultValue(False)> _
+    Public Property RainbowMode As Boolean
+        Get
+            Return blnRainbowMode
+        End Get
+        Set(ByVal value As Boolean)
+            blnRainbowMode = value
+            Me.Refresh()
+        End Set
+    End Property
+
 #End Region
 
 #Region "Public Functions"
