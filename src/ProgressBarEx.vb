@@ -83,6 +83,8 @@ Public Class ProgressBarEx
         Set(ByVal value As Integer)
             If value < 0 Then Throw New System.Exception("O valor '" & value.ToString & "' não é válido para 'Minimum'. 'Minimum' deve ser maior ou igual a 0." & vbNewLine & "Nome do parâmetro: 'Minimum'")
             intMinimum = value
+            If intMaximum < value Then intMaximum = value
+            If intValue < value Then intValue = value
             ' Refresh repaints at once, so the bar shows each change straight away.
             Me.Refresh()
         End Set
@@ -96,6 +98,8 @@ Public Class ProgressBarEx
         Set(ByVal value As Integer)
             If value < 0 Then Throw New System.Exception("O valor '" & value.ToString & "' não é válido para 'Maximum'. 'Maximum' deve ser maior ou igual a 0." & vbNewLine & "Nome do parâmetro: 'Maximum'")
             intMaximum = value
+            If intMinimum > value Then intMinimum = value
+            If intValue > value Then intValue = value
             Me.Refresh()
         End Set
     End Property
@@ -106,8 +110,8 @@ Public Class ProgressBarEx
             Return intValue
         End Get
         Set(ByVal value As Integer)
-            ' Both bounds are inclusive. The Minimum and Maximum setters never re-check the stored
-            ' value, so a range change can leave Value outside it.
+            ' Both bounds are inclusive. The Minimum and Maximum setters move Value, and the other
+            ' bound, along when a range change would leave them outside it.
             If value >= intMinimum And value <= intMaximum Then
                 intValue = value
                 Me.Refresh()
