@@ -200,8 +200,8 @@ Public Class ProgressBarEx
         Dim intBarWidth As Integer = Me.Width
         Dim intBarHeight As Integer = Me.Height
         ' Fill width per unit of range. Example: client width 99 and range 0 to 100 give 1.0 pixel
-        ' per unit, so Value 40 fills 40 pixels.
-        Dim sngPercent As Single = (Me.ClientSize.Width + 1) / (Maximum - Minimum)
+        ' per unit, so Value 40 fills 40 pixels. An empty range counts as one unit, so it shows 0%.
+        Dim sngPercent As Single = (Me.ClientSize.Width + 1) / Math.Max(Maximum - Minimum, 1)
         Dim sngValue As Single = sngPercent * (intValue - intMinimum)
 
         'Draws the background.
@@ -233,7 +233,7 @@ Public Class ProgressBarEx
         If blnShowProgressText Then
             ' The percentage is measured from Minimum. Example: range 50 to 250 with Value 150
             ' shows 50%. Truncation means 99.9 shows 99, so 100% appears only at Maximum.
-            Dim sngPercentage As Single = 100 * (intValue - intMinimum) / (Maximum - Minimum)
+            Dim sngPercentage As Single = 100 * (intValue - intMinimum) / Math.Max(Maximum - Minimum, 1)
             Dim strText As String = Math.Truncate(sngPercentage).ToString() & "%"
             textSize = e.Graphics.MeasureString(strText, Me.Font)
             ' Centres the text on the control, raised one pixel above the true middle.
