@@ -204,28 +204,33 @@ Public Class ProgressBarEx
         Dim sngPercent As Single = (Me.ClientSize.Width + 1) / Math.Max(Maximum - Minimum, 1)
         Dim sngValue As Single = sngPercent * (intValue - intMinimum)
 
-        'Draws the background.
-        e.Graphics.FillRectangle(New SolidBrush(Color.LightGray), 0, 0, intBarWidth, intBarHeight)
+        'Draws the background. The one brush is recoloured for each part and disposed at the end.
+        Dim objBrush As New SolidBrush(Color.LightGray)
+        e.Graphics.FillRectangle(objBrush, 0, 0, intBarWidth, intBarHeight)
 
         'Draws the progress bar color.
         If blnRainbowMode Then
             Dim objRandGreen As New Random
             Dim objRandRed As New Random
             Dim objRandBlue As New Random
-            e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(objRandBlue.Next(0, 255), objRandGreen.Next(0, 255), objRandBlue.Next(0, 255))), 0, 0, sngValue, intBarHeight)
+            objBrush.Color = Color.FromArgb(objRandBlue.Next(0, 255), objRandGreen.Next(0, 255), objRandBlue.Next(0, 255))
+            e.Graphics.FillRectangle(objBrush, 0, 0, sngValue, intBarHeight)
         Else
-            e.Graphics.FillRectangle(New SolidBrush(clrBgColor), 0, 0, sngValue, intBarHeight)
+            objBrush.Color = clrBgColor
+            e.Graphics.FillRectangle(objBrush, 0, 0, sngValue, intBarHeight)
         End If
 
         'Draws reflection effect.
         If blnShowReflection Then
             ' Bars at least 13 pixels tall get two stacked 3-pixel bands. Shorter bars get one
             ' band of (height - 2) \ 2 pixels, for example 4 pixels at height 10.
+            objBrush.Color = Color.FromArgb(150, 255, 255, 255)
             If intBarHeight >= 13 Then
-                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(150, 255, 255, 255)), 0, 0, intBarWidth, 3)
-                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(125, 255, 255, 255)), 0, 3, intBarWidth, 3)
+                e.Graphics.FillRectangle(objBrush, 0, 0, intBarWidth, 3)
+                objBrush.Color = Color.FromArgb(125, 255, 255, 255)
+                e.Graphics.FillRectangle(objBrush, 0, 3, intBarWidth, 3)
             Else
-                e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(150, 255, 255, 255)), 0, 0, intBarWidth, (intBarHeight - 2) \ 2)
+                e.Graphics.FillRectangle(objBrush, 0, 0, intBarWidth, (intBarHeight - 2) \ 2)
             End If
         End If
 
@@ -237,8 +242,10 @@ Public Class ProgressBarEx
             Dim strText As String = Math.Truncate(sngPercentage).ToString() & "%"
             textSize = e.Graphics.MeasureString(strText, Me.Font)
             ' Centres the text on the control, raised one pixel above the true middle.
-            e.Graphics.DrawString(strText, Me.Font, New SolidBrush(clrProgressTextColor), intBarWidth / 2 - textSize.Width / 2, intBarHeight / 2 - textSize.Height / 2 - 1)
+            objBrush.Color = clrProgressTextColor
+            e.Graphics.DrawString(strText, Me.Font, objBrush, intBarWidth / 2 - textSize.Width / 2, intBarHeight / 2 - textSize.Height / 2 - 1)
         End If
+        objBrush.Dispose()
     End Sub
 
     ''' <summary>
