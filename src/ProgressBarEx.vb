@@ -18,7 +18,7 @@ Public Class ProgressBarEx
     Private intMinimum As Integer = 0
     Private intMaximum As Integer = 100
     Private intValue As Integer = 0
-    Private clrBgColor As Color = Drawing.Color.LimeGreen
+    Private clrProgressBarColor As Color = Drawing.Color.LimeGreen
     Private clrProgressTextColor As Color = Drawing.Color.Black
     Private blnShowProgressText As Boolean = True
     Private blnShowReflection As Boolean = True
@@ -124,10 +124,10 @@ Public Class ProgressBarEx
     <DefaultValue(GetType(Color), "50, 205, 50")> _
     Public Property ProgressBarColor As Color
         Get
-            Return clrBgColor
+            Return clrProgressBarColor
         End Get
         Set(ByVal value As Color)
-            clrBgColor = value
+            clrProgressBarColor = value
             Me.Refresh()
         End Set
     End Property
@@ -216,7 +216,7 @@ Public Class ProgressBarEx
             objBrush.Color = Color.FromArgb(objRandBlue.Next(0, 255), objRandGreen.Next(0, 255), objRandBlue.Next(0, 255))
             e.Graphics.FillRectangle(objBrush, 0, 0, sngValue, intBarHeight)
         Else
-            objBrush.Color = clrBgColor
+            objBrush.Color = clrProgressBarColor
             e.Graphics.FillRectangle(objBrush, 0, 0, sngValue, intBarHeight)
         End If
 
