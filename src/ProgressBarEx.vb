@@ -194,9 +194,6 @@ Public Class ProgressBarEx
         On Error Resume Next
 
         'Calculates the percent.
-        Dim objRect As Point = Me.Location
-        Dim intPosX As Integer = objRect.X
-        Dim intPosY As Integer = objRect.Y
         Dim intBarWidth As Integer = Me.Width
         Dim intBarHeight As Integer = Me.Height
         ' Fill width per unit of range. Example: client width 99 and range 0 to 100 give 1.0 pixel
