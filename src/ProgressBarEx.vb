@@ -198,8 +198,8 @@ Public Class ProgressBarEx
         Dim intBarHeight As Integer = Me.Height
         ' Fill width per unit of range. Example: client width 99 and range 0 to 100 give 1.0 pixel
         ' per unit, so Value 40 fills 40 pixels. An empty range counts as one unit, so it shows 0%.
-        Dim sngPercent As Single = (Me.ClientSize.Width + 1) / Math.Max(Maximum - Minimum, 1)
-        Dim sngValue As Single = sngPercent * (intValue - intMinimum)
+        Dim sngPixelsPerUnit As Single = (Me.ClientSize.Width + 1) / Math.Max(Maximum - Minimum, 1)
+        Dim sngFillWidth As Single = sngPixelsPerUnit * (intValue - intMinimum)
 
         'Draws the background. The one brush is recoloured for each part and disposed at the end.
         Dim objBrush As New SolidBrush(Color.LightGray)
@@ -211,10 +211,10 @@ Public Class ProgressBarEx
             Dim objRandRed As New Random
             Dim objRandBlue As New Random
             objBrush.Color = Color.FromArgb(objRandBlue.Next(0, 255), objRandGreen.Next(0, 255), objRandBlue.Next(0, 255))
-            e.Graphics.FillRectangle(objBrush, 0, 0, sngValue, intBarHeight)
+            e.Graphics.FillRectangle(objBrush, 0, 0, sngFillWidth, intBarHeight)
         Else
             objBrush.Color = clrProgressBarColor
-            e.Graphics.FillRectangle(objBrush, 0, 0, sngValue, intBarHeight)
+            e.Graphics.FillRectangle(objBrush, 0, 0, sngFillWidth, intBarHeight)
         End If
 
         'Draws reflection effect.
